@@ -46,7 +46,6 @@ Public Class XRGraphPlotData
     ''' </summary>
     Private m_execFirstTime As Boolean = True
     Public Overrides Function genFuncCallScript() As String
-        Dim pn As String = "[XRGraphPlotData.genFuncCallScript]"
         If m_execFirstTime Then
 
             ClearOldTempImgPaths()
@@ -99,7 +98,7 @@ Public Class XRGraphPlotData
             Next
         End If
 
-        script += "" + _T + ")" + vbCrLf
+        script += _T + ")" + vbCrLf
 
         Return script
     End Function
